@@ -324,7 +324,7 @@ Public Class mFrmMT0224
             'タイトル表示
             .CntHP.mcntHP_Init()
             .CntHP.mcntHP_NAME(0) = gHeaderTitle    '## P101 mdiヘッダ名称
-            .CntHP.mcntHP_NAME(1) = gstrName          'mdiヘッダ会社
+            .CntHP.mcntHP_NAME(1) = gstrIni名称          'mdiヘッダ会社
             .CntHP.mcntHP_NAME(2) = gstrVER           'mdiヘッダバージョン
             .CntHP.mcntHP_NAME(3) = "店舗番号:"
             .CntHP.mcntHP_NAME(4) = Format(gintIni店舗, "####0")
