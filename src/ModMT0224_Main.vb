@@ -212,8 +212,16 @@ Public Module ModMT0224_Main
     Public gudt帳票ヘッダー項目Data(0 To 4) As 帳票ヘッダー項目Data
 
     Public Sub Main()
+        Dim frmMain As New mFrmMT0224
         Application.EnableVisualStyles()
-        Application.Run(New mFrmMT0224)
+        '使用不可のフォームは Mono では閉じられないため、範囲画面が閉じた後にここで閉じる
+        AddHandler frmMain.Shown, Sub()
+                                      If Not frmMain.IsDisposed Then
+                                          frmMain.Enabled = True
+                                          frmMain.Close()
+                                      End If
+                                  End Sub
+        Application.Run(frmMain)
     End Sub
 
     '店舗名称取得　無ければ""
