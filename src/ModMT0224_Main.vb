@@ -214,13 +214,8 @@ Public Module ModMT0224_Main
     Public Sub Main()
         Dim frmMain As New mFrmMT0224
         Application.EnableVisualStyles()
-        '使用不可のフォームは Mono では閉じられないため、範囲画面が閉じた後にここで閉じる
-        AddHandler frmMain.Shown, Sub()
-                                      If Not frmMain.IsDisposed Then
-                                          frmMain.Enabled = True
-                                          frmMain.Close()
-                                      End If
-                                  End Sub
+        '使用不可のフォームは Mono では Close されないため、使用可にして起動する
+        frmMain.Enabled = True
         Application.Run(frmMain)
     End Sub
 

@@ -242,6 +242,8 @@ Public Class mFrmMT0224
         mstrCommand = Command()
         '---------------------------------------------------------------------------
         subXml_画面定義_Read()
+        ' A definition that could not be read closed the form, and FormClosed released the objects.
+        If gobjCommDB Is Nothing Then Exit Sub
         '---------------------------------------------------------------------------
         '期首と締日を取得する
         gobjSystm.subシステム_Clear_All()
@@ -277,6 +279,7 @@ Public Class mFrmMT0224
     ''' This form closes once the range form closes.
     ''' </summary>
     Private Sub FrmMT0224_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        If gFrmプリント範囲 Is Nothing Then Exit Sub
         With gFrmプリント範囲
             'イベントの定義
             '(１)Shownイベントから呼ぶイベント
