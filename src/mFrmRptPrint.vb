@@ -36,7 +36,6 @@ Public Class mFrmRptPrint
     Private Sub mFrmRptPrint_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = gstrPGMID & gHeaderTitle
         Me.StartPosition = FormStartPosition.CenterScreen
-        Me.KeyPreview = True
         fncPage_Set()
         mobjDoc.DocumentName = gHeaderTitle
         mobjDoc.PrintController = New StandardPrintController
@@ -63,8 +62,9 @@ Public Class mFrmRptPrint
         End With
         lbl頁.SetBounds(290, 12, 200, 20)
         pnl.Controls.AddRange(New Control() {btn閉じる, btn前頁, btn次頁, lbl頁})
-        mobjPreview = New PrintPreviewControl With {.Dock = DockStyle.Fill, .AutoZoom = True}
-        subPage_Settings()
+        mobjPreview = New PrintPreviewControl With {.Dock = DockStyle.Fill, .AutoZoom = True, .Rows = 1, .Columns = 1}
+        'Mono のプレビューは横向きを無視するため、横長の用紙にする
+        mobjDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mint幅, mint高)
         mobjPreview.Document = mobjDoc
         Me.Controls.Add(mobjPreview)
         Me.Controls.Add(pnl)
@@ -262,17 +262,20 @@ Public Class mFrmRptPrint
     End Sub
 
     'F1：閉じる　PageUp/PageDown：頁めくり
-    Private Sub mFrmRptPrint_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
-        If gintPrintType <> 1 Then
-            Exit Sub
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If gintPrintType = 1 Then
+            Select Case keyData
+                Case Keys.F1
+                    Me.Close()
+                    Return True
+                Case Keys.PageUp
+                    subPreview_Page(mobjPreview.StartPage - 1)
+                    Return True
+                Case Keys.PageDown
+                    subPreview_Page(mobjPreview.StartPage + 1)
+                    Return True
+            End Select
         End If
-        Select Case e.KeyCode
-            Case Keys.F1
-                Me.Close()
-            Case Keys.PageUp
-                subPreview_Page(mobjPreview.StartPage - 1)
-            Case Keys.PageDown
-                subPreview_Page(mobjPreview.StartPage + 1)
-        End Select
-    End Sub
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 End Class
