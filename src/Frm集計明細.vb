@@ -141,7 +141,7 @@ Public Class Frm集計明細
                 strWhere = " AND S.KAISYA = @kaisya AND S.TNTENPO = @tntenpo AND S.TNMTNO = @tnmtno"
                 fncPara("kaisya", gintIni会社) : fncPara("tntenpo", gintIni店舗) : fncPara("tnmtno", gintIni端末)
             Else
-                strFrom = "TENPO S CROSS JOIN SYOHN P"
+                strFrom = "(SELECT TENPO.TENPO, SYOHN.SYOHN FROM TENPO, SYOHN) S JOIN SYOHN P ON P.SYOHN = S.SYOHN"
             End If
             strGroup = ""
         Else
@@ -174,7 +174,7 @@ Public Class Frm集計明細
                     strPart.Add("SELECT Z.TENPO, Z.SYOHN, 0, (CASE Z.KBN" & strCase & " ELSE 0 END) * Z.KOSU FROM ZAIDATA Z LEFT JOIN TD ON TD.TENPO = Z.TENPO WHERE Z.ZDATE > " & strTD)
                 End If
                 If gPara取得(11).blnGetFlag Then    '売上
-                    strPart.Add("SELECT U.TENPO, U.SYOHN, 0, @k11 * U.KOSU FROM URIAGE U LEFT JOIN TD ON TD.TENPO = U.TENPO WHERE U.URIDATE > " & strTD & fnc売上条件())
+                    strPart.Add("SELECT U.TENPO, U.SYOHN, 0, @k11 * U.KOSU FROM URIAGE U LEFT JOIN TD ON TD.TENPO = U.TENPO WHERE U.URIDATE > " & strTD)
                     fncPara("k11", gPara取得(11).intTotal41)
                 End If
             End If
@@ -245,7 +245,7 @@ Public Class Frm集計明細
         gudtOutTable_1 = dtb
     End Sub
 
-    '担当者・得意先・レジ（売上のみ）
+    '担当者・得意先・レジ（期間売上のみ：在庫は現在の数）
     Private Function fnc売上条件() As String
         Return fnc範囲条件("U.TANTO", 11, False, Nothing) & fnc範囲条件("U.TOKUI", 12, False, Nothing) & fnc範囲条件("U.REJI", 20, False, Nothing)
     End Function

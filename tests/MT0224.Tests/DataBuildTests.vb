@@ -27,20 +27,28 @@ Public Class DataBuildTests
         Return GetType(mFrmMT0224).GetMethod(strName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, objArgs)
     End Function
 
-    '範囲画面の全ての箱を全範囲に（売上期間 2026/12、対象在庫 -100～99999、個別店舗＋店舗合計）
+    Private Shared ReadOnly Property frm範囲 As Frmプリント範囲
+        Get
+            Return gFrmプリント範囲
+        End Get
+    End Property
+
+    '範囲画面の読まれる箱を全範囲に（売上期間 2026/12、対象在庫 -100～99999、個別店舗＋店舗合計）
     Private Shared Sub subRange()
         With gFrmプリント範囲
-            For Each strItem As String In {"店舗,0,99999", "日付,2026/12/01,2026/12/31", "年月日,2026/12/16,2026/12/16", "大分類,0,9999",
-                                           "分類,0,9999", "部門,0,9999", "仕入先,0,999999", "メーカー,0,999999999", "クラス,0,9999",
-                                           "商品,0,9999999999999", "担当者,0,99999", "得意先,0,999999", "レジ,0,9999", "カラー,0,999",
-                                           "サイズ,0,999", "レポート,-100,99999"}
+            For Each strItem As String In {"店舗,0,99999", "日付,2026/12/01,2026/12/31", "年月日,2026/12/16,2026/12/16", "分類,0,9999",
+                                           "部門,0,9999", "仕入先,0,999999", "メーカー,0,999999999", "担当者,0,99999", "レポート,-100,99999"}
                 Dim s() As String = strItem.Split(","c)
-                CType(CallByName(gFrmプリント範囲, "txt" & s(0) & "From", CallType.Get), TextBox).Text = s(1)
-                CType(CallByName(gFrmプリント範囲, "txt" & s(0) & "To", CallType.Get), TextBox).Text = s(2)
+                subBox(s(0), s(1), s(2))
             Next
-            .txt品番From.Text = "" : .txt品番to.Text = "zzzzzzzzzzzzzzz"
+            subBox("品番", "", "zzzzzzzzzzzzzzz")
             .chk1_1.Checked = True : .chk1_2.Checked = True : .chk2_1.Checked = False
         End With
+    End Sub
+
+    Private Shared Sub subBox(ByVal strBox As String, ByVal strFrom As String, ByVal strTo As String)
+        CType(CallByName(gFrmプリント範囲, "txt" & strBox & "From", CallType.Get), TextBox).Text = strFrom
+        CType(CallByName(gFrmプリント範囲, "txt" & strBox & "To", CallType.Get), TextBox).Text = strTo
     End Sub
 
     'F5～F8 と同じ条件読込・データ作成　結果は gdtbMain
@@ -48,29 +56,43 @@ Public Class DataBuildTests
         Return CBool(fncCall("fnc実行条件チェック")) AndAlso CBool(fncCall("Fncデータ取得実行"))
     End Function
 
-    Private Shared Function fncRows() As String
-        Return String.Join(" ", gdtbMain.Rows.Cast(Of DataRow).Select(Function(r) r("TENPO") & ":" & r("SYOHN") & "=" & r("UKOSU") & "/" & r("ZKOSU")))
+    '店舗:商品=売上/在庫（;商品名称/部門/原単価/売単価/メーカー）
+    Private Shared Function fncRows(Optional ByVal blnDetail As Boolean = False) As String
+        Return String.Join(" ", gdtbMain.Rows.Cast(Of DataRow).Select(Function(r) r("TENPO") & ":" & r("SYOHN") & "=" & CInt(r("UKOSU")) & "/" & CInt(r("ZKOSU")) &
+                               If(blnDetail, ";" & r("NAME") & "/" & r("BUMON") & "/" & r("DKIN") & "/" & r("UKIN") & "/" & r("MAKER"), "")))
     End Function
+
+    '棚卸ワーク（端末/店舗:商品）
+    Private Shared Function fncTanakan() As String
+        Using cnn = fncConnection(), cmd As New Npgsql.NpgsqlCommand("SELECT COALESCE(string_agg(TNMTNO||'/'||TENPO||':'||SYOHN, ' ' ORDER BY TNMTNO, TENPO, SYOHN), '') FROM TANAKAN", cnn)
+            Return CStr(cmd.ExecuteScalar())
+        End Using
+    End Function
+
+    '起動して範囲を既定にし、メッセージボックス・ファイル選択に答えながら subAction を行う
+    Private Sub subGo(ByVal subAction As Action)
+        subRun(Sub()
+                   Using fncAnswerer()
+                       subRange()
+                       subAction()
+                   End Using
+               End Sub)
+    End Sub
 
     'メッセージボックスとファイル選択（Mono の CommonDialog+DialogForm）に Timer から答える
     Private Function fncAnswerer() As Timer
+        Dim fncFld = Function(obj As Object, typ As Type, strName As String) typ.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
                                  For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
-                                     Dim fld As FieldInfo = frm.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                     If fld IsNot Nothing Then
-                                         mstrMsg.Add(CStr(fld.GetValue(frm)))
+                                     If frm.GetType.Name = "MessageBoxForm" Then
+                                         mstrMsg.Add(CStr(fncFld(frm, frm.GetType, "msgbox_text")))
                                          frm.Close()
                                      ElseIf frm.GetType.Name = "DialogForm" Then
                                          mblnDialog = True
-                                         Dim dlg As Object = frm.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
-                                         Dim fnc = Function(strF As String) GetType(FileDialog).GetField(strF, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
-                                         If mstrFile = "" Then
-                                             CType(fnc("cancelButton"), Button).PerformClick()
-                                         Else
-                                             CType(fnc("fileNameComboBox"), ComboBox).Text = mstrFile
-                                             CType(fnc("openSaveButton"), Button).PerformClick()
-                                         End If
+                                         Dim dlg As Object = fncFld(frm, frm.GetType, "owner")
+                                         If mstrFile <> "" Then CType(fncFld(dlg, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = mstrFile
+                                         CType(fncFld(dlg, GetType(FileDialog), If(mstrFile = "", "cancelButton", "openSaveButton")), Button).PerformClick()
                                      End If
                                  Next
                              End Sub
@@ -84,24 +106,163 @@ Public Class DataBuildTests
         Directory.CreateDirectory(strDir)
         mstrFile = Path.Combine(strDir, "発注検討表２_MT0224.csv")
         Dim strMsgLine As String = ""
-        subRun(Sub()
-                   subRange()
-                   Using fncAnswerer()
-                       fncCall("gFrmプリント範囲_Out", 8)
-                   End Using
-                   strMsgLine = gFrmプリント範囲.CntFP.mcntFPstrMsg
-               End Sub)
+        Dim a As String = "10,メーカーA,りんご,1,80,120,", b As String = "20,メーカーB,みかん,2,50,90,", c As String = "10,メーカーA,ぶどう,3,300,500,"
+        subGo(Sub()
+                  fncCall("gFrmプリント範囲_Out", 8)
+                  strMsgLine = frm範囲.CntFP.mcntFPstrMsg
+              End Sub)
         Assert.Equal({"発注検討表２(MT0224)", "", "店舗,店舗名称,順位,商品,メーカー,メーカー名称,商品名称,部門,原単価,売単価,期間売上,在庫数,",
-                      "1,本店,1,101,10,メーカーA,りんご,1,80,120,5,8,",
-                      "1,本店,2,102,20,メーカーB,みかん,2,50,90,3,0,",
-                      "1,本店,3,103,10,メーカーA,ぶどう,3,300,500,0,2,",
-                      "2,駅前店,1,101,10,メーカーA,りんご,1,80,120,2,9,",
-                      "2,駅前店,2,103,10,メーカーA,ぶどう,3,300,500,2,-2,",
-                      "99999,店舗合計,1,101,10,メーカーA,りんご,1,80,120,7,17,",
-                      "99999,店舗合計,2,102,20,メーカーB,みかん,2,50,90,3,0,",
-                      "99999,店舗合計,3,103,10,メーカーA,ぶどう,3,300,500,2,0,"}, File.ReadAllLines(mstrFile, Shift_JIS))
+                      "1,本店,1,101," & a & "5,8,", "1,本店,2,102," & b & "3,0,", "1,本店,3,103," & c & "0,2,",
+                      "2,駅前店,1,101," & a & "2,9,", "2,駅前店,2,103," & c & "2,-2,",
+                      "99999,店舗合計,1,101," & a & "7,17,", "99999,店舗合計,2,102," & b & "3,0,", "99999,店舗合計,3,103," & c & "2,0,"},
+                     File.ReadAllLines(mstrFile, Shift_JIS))
         Assert.Equal("ＣＳＶファイルの作成が終了しました。", strMsgLine)
         Assert.Equal(strDir, gstrIniCSV_WRITE_PATHLast)
         Assert.Contains("<XmlCSV_WRITE_PATHLast>" & strDir & "<", File.ReadAllText(Path.Combine(gstrTestDir, "INI", "初期設定.xml"), Shift_JIS))
+    End Sub
+
+    <Fact>
+    Public Sub F8_NoDataMessage15WithoutDialog_BadNameMessage21_CancelMessage22()
+        Dim strMsgLine As New List(Of String)
+        Dim blnDialog As Boolean = True
+        mstrFile = Path.Combine(Path.GetTempPath(), "mt0224_" & Guid.NewGuid.ToString("N") & ".txt")
+        subGo(Sub()
+                  subBox("日付", "2025/01/01", "2025/01/31")
+                  subBox("レポート", "1000", "99999")
+                  fncCall("gFrmプリント範囲_Out", 8)
+                  blnDialog = mblnDialog
+                  subRange()
+                  fncCall("gFrmプリント範囲_Out", 8)     '.csv でない名前
+                  strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
+                  mstrFile = ""
+                  fncCall("gFrmプリント範囲_Out", 8)     'キャンセル
+                  strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
+              End Sub)
+        Assert.Equal({"該当するデータがありません。条件を指定し直してください。"}, mstrMsg)
+        Assert.False(blnDialog)
+        Assert.Equal({"ファイル名が正しくありません。拡張子を確認してください。", "ファイルの書出しを中止しました。"}, strMsgLine)
+    End Sub
+
+    <Fact>
+    Public Sub Request41_SumsFlaggedQuantitiesWithSigns_AfterTheChosenStocktake()
+        Dim strRows As String = ""
+        subGo(Sub()
+                  With gFrm集計明細
+                      .subPara_new()
+                      .gintTanaDate = 20261001
+                      .gPara基本(3).intGroup = 0 : .gPara基本(10).intGroup = 1
+                      .gPara取得(41).blnGetFlag = True
+                      For Each k As Integer In {1, 7, 9, 11}      '8 移動入・10 調整は対象外
+                          .gPara取得(k).blnGetFlag = True
+                          .gPara取得(k).intTotal41 = If(k = 11, -1, 1)
+                      Next
+                      .ShowDialog()
+                      strRows = String.Join(" ", .gudtOutTable_1.Rows.Cast(Of DataRow).Select(Function(r) r("GTENPO") & ":" & r("GSYOHN") & "=" & CInt(r("TOT1_KOSU"))))
+                  End With
+              End Sub)
+        '店舗1 101：棚卸99＋仕入1000＋6－移動出3－売上7－5　店舗2 101：仕入8－売上2
+        Assert.Equal("1:101=1090 1:102=-3 2:101=6 2:103=-2", strRows)
+    End Sub
+
+    <Fact>
+    Public Sub Conditions_StoreRange_SingleDepartment_MakerFreeSet_HinbanText_SalesStaff()
+        Dim lst As New List(Of String)
+        subGo(Sub()
+                  frm範囲.gFrmメーカー選択.mintmaker_Max = 2
+                  frm範囲.gFrmメーカー選択.mudtmaker_SET = {New 選択_SET With {.intCd = 10, .blnSEL = True}, New 選択_SET With {.intCd = 20}}
+                  '項目,Flag,ToTxtFlag,箱,From,To　（部門は From のみ、メーカーは自由選択）
+                  For Each strCase As String In {"1,1,1,店舗,2,99999", "6,1,0,部門,2,9999", "8,10,0,メーカー,0,0", "16,1,1,品番,B,C-300", "11,1,1,担当者,2,2"}
+                      Dim c() As String = strCase.Split(","c)
+                      Dim udt As 項目Data = gudt項目Data(CInt(c(0)))
+                      subRange()
+                      frm範囲.chk1_2.Checked = False
+                      gudt項目Data(CInt(c(0))).mintFlag = CInt(c(1)) : gudt項目Data(CInt(c(0))).mintToTxtFlag = CInt(c(2))
+                      subBox(c(3), c(4), c(5))
+                      fncBuild()
+                      lst.Add(fncRows())
+                      gudt項目Data(CInt(c(0))) = udt
+                  Next
+              End Sub)
+        '担当者 2 の売上のみ（在庫はそのまま）
+        Assert.Equal({"2:101=2/9 2:103=2/-2", "1:102=3/0", "1:101=5/8 1:103=0/2 2:101=2/9 2:103=2/-2", "1:102=3/0 1:103=0/2 2:103=2/-2",
+                      "1:102=3/0 1:101=0/8 1:103=0/2 2:103=2/-2 2:101=0/9"}, lst)
+    End Sub
+
+    <Fact>
+    Public Sub PrintStores_PerStoreOnly_TotalOnly_ReplaceThisTerminalsTanakanRows()
+        subSQL("INSERT INTO TANAKAN VALUES (1,1,1,5,999),(1,1,2,1,101)")
+        Dim lst As New List(Of String)
+        subGo(Sub()
+                  frm範囲.chk1_2.Checked = False
+                  fncBuild()
+                  lst.Add(fncRows())
+                  lst.Add(fncTanakan())
+                  subRange()
+                  frm範囲.chk1_1.Checked = False
+                  subBox("店舗", "2", "2")
+                  fncBuild()
+                  lst.Add(fncRows(True))
+                  lst.Add(fncTanakan())
+              End Sub)
+        Assert.Equal({"1:101=5/8 1:102=3/0 1:103=0/2 2:101=2/9 2:103=2/-2", "1/1:101 1/1:102 1/1:103 1/2:101 1/2:103 2/1:101",
+                      "99999:101=2/9;りんご/1/80/120/10 99999:103=2/-2;ぶどう/3/300/500/10", "1/99999:101 1/99999:103 2/1:101"}, lst)
+    End Sub
+
+    <Fact>
+    Public Sub Filters_StockRange_AndZeroSalesExcluded()
+        Dim lst As New List(Of String)
+        subGo(Sub()
+                  For Each strCase As String In {"0,5,False", "-5,5,False", "-100,99999,True"}
+                      Dim s() As String = strCase.Split(","c)
+                      subBox("レポート", s(0), s(1))
+                      frm範囲.chk2_1.Checked = CBool(s(2))
+                      fncBuild()
+                      lst.Add(fncRows())
+                  Next
+              End Sub)
+        Assert.Equal({"1:102=3/0 1:103=0/2 99999:102=3/0 99999:103=2/0",
+                      "1:102=3/0 1:103=0/2 2:103=2/-2 99999:102=3/0 99999:103=2/0",
+                      "1:101=5/8 1:102=3/0 2:101=2/9 2:103=2/-2 99999:101=7/17 99999:102=3/0 99999:103=2/0"}, lst)
+    End Sub
+
+    <Fact>
+    Public Sub Cancel_ButtonF3OrFailingQuery_StopsTheBuild()
+        Dim lst As New List(Of Boolean)
+        subGo(Sub()
+                  For Each subPress As Action(Of Frm集計明細) In {Sub(f) f.btn中止.PerformClick(),
+                                                               Sub(f) GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {New KeyEventArgs(Keys.F3)})}
+                      Dim h As EventHandler = Sub(o, e) subPress(CType(o, Frm集計明細))
+                      AddHandler gFrm集計明細.Shown, h
+                      lst.Add(fncBuild())
+                      lst.Add(gFrm集計明細.gblnCancel)
+                      RemoveHandler gFrm集計明細.Shown, h
+                  Next
+                  subSQL("ALTER TABLE TANA RENAME TO TANA_X")
+                  Try
+                      lst.Add(fncBuild())
+                  Finally
+                      subSQL("ALTER TABLE TANA_X RENAME TO TANA")
+                  End Try
+              End Sub)
+        Assert.Equal({False, True, False, True, False}, lst)
+        Assert.Single(mstrMsg)       '集計の失敗のみ（15 は出ない）
+        Assert.Contains("tana", mstrMsg(0))
+    End Sub
+
+    <Fact>
+    Public Sub Threshold_2000StoreRowsTakeRequest68_FewerTakeRequest67()
+        '997 商品×2 店舗＋既存 5 行＝1999 行、次に 1 行足して 2000 行
+        subSQL("INSERT INTO SYOHN (SYOHN,NAME,BUMON,MAKER,GENKA,BAIKA) SELECT n, 'P'||n, 5, 20, 1, 2 FROM generate_series(1000,1997) n;" &
+               "INSERT INTO URIAGE (TENPO,URIDATE,SYOHN,KOSU) SELECT t, 20261210, n, 1 FROM generate_series(1000,1996) n, generate_series(1,2) t")
+        Dim lst As New List(Of String)
+        subGo(Sub()
+                  For i As Integer = 0 To 1
+                      subSQL("TRUNCATE TANAKAN")
+                      fncBuild()
+                      lst.Add(gdtbMain.Rows.Count & ";" & fncTanakan().Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Length & ";" & fncRows(True).Split(" "c).Last & ";" & gdtbMain.Rows.Find({gint全店情報, 101L})("NAME"))
+                      subSQL("INSERT INTO URIAGE (TENPO,URIDATE,SYOHN,KOSU) VALUES (1, 20261211, 1997, 1)")
+                  Next
+              End Sub)
+        Assert.Equal({"2999;1999;99999:1996=2/-2;P1996/5/1/2/20;りんご", "3001;0;99999:1997=1/-1;P1997/5/1/2/20;りんご"}, lst)
     End Sub
 End Class
