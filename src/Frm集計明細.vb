@@ -129,7 +129,7 @@ Public Class Frm集計明細
         Dim strSel As String
         Dim strFrom As String
         Dim strWhere As String = ""
-        Dim strGroup As String = ""
+        Dim blnSum As Boolean = False           '実績の集計（GROUP BY）
         mcmd = New NpgsqlCommand("", gcnnMate)
 
         If gPara取得(67).blnGetFlag Or gPara取得(68).blnGetFlag Then
@@ -143,7 +143,6 @@ Public Class Frm集計明細
             Else
                 strFrom = "(SELECT TENPO.TENPO, SYOHN.SYOHN FROM TENPO, SYOHN) S JOIN SYOHN P ON P.SYOHN = S.SYOHN"
             End If
-            strGroup = ""
         Else
             '実績（51:売上数 41:在庫数）を１つの表にして集計
             Dim strPart As New List(Of String)
@@ -186,7 +185,7 @@ Public Class Frm集計明細
             strSel = ""
             If gPara取得(51).blnGetFlag Then strSel = "SUM(S.V51) AS URIALL_KOSU"
             If gPara取得(41).blnGetFlag Then strSel = strSel & If(strSel = "", "", ", ") & "SUM(S.V41) AS TOT1_KOSU"
-            strGroup = " GROUP BY"
+            blnSum = True
         End If
 
         '店舗条件（全店コードのワークは店舗条件なし）
@@ -202,7 +201,7 @@ Public Class Frm集計明細
         strWhere = strWhere & fnc範囲条件("P.CLASS", 9, False, Nothing)
         strWhere = strWhere & fnc範囲条件("S.SYOHN", 10, False, Nothing)
         If gPara基本(26).blnWhereFlag Then
-            strWhere = strWhere & " AND P.HINBAN BETWEEN @hin1 AND @hin2"
+            strWhere = strWhere & " AND P.HINBAN COLLATE ""C"" BETWEEN @hin1 AND @hin2"
             fncPara("hin1", gstrHINBANFrom) : fncPara("hin2", gstrHINBANTo)
         End If
         strWhere = strWhere & fnc範囲条件("P.COLOR", 27, False, Nothing)
@@ -210,22 +209,13 @@ Public Class Frm集計明細
         strWhere = strWhere & fnc範囲条件("P.KISETU", 29, mblnKisetuFree, mudtKISETU_SET)
 
         'グループ項目（G＋キー列、グループ順）
-        Dim strG As String = ""
-        Dim strKey As String = ""
-        For intLvl As Integer = 0 To 30
-            For Each i As Integer In New Integer() {3, 10}
-                If gPara基本(i).intGroup = intLvl Then
-                    Dim strCol As String = If(i = 3, "TENPO", "SYOHN")
-                    strG = strG & "S." & strCol & " AS G" & strCol & ", "
-                    strKey = strKey & If(strKey = "", "", ", ") & "S." & strCol
-                End If
-            Next
+        Dim lstKey As New List(Of String)
+        For Each i As Integer In New Integer() {3, 10}.OrderBy(Function(x) gPara基本(x).intGroup)
+            If gPara基本(i).intGroup >= 0 Then lstKey.Add(If(i = 3, "TENPO", "SYOHN"))
         Next
-        If strGroup <> "" Then
-            strGroup = If(strKey = "", "", " GROUP BY " & strKey)
-        End If
-        mcmd.CommandText = mcmd.CommandText & "SELECT " & strG & strSel & " FROM " & strFrom & " WHERE TRUE" & strWhere & strGroup &
-            If(strKey = "", "", " ORDER BY " & strKey)
+        Dim strKey As String = String.Join(", ", lstKey.Select(Function(x) "S." & x))
+        mcmd.CommandText = mcmd.CommandText & "SELECT " & String.Concat(lstKey.Select(Function(x) "S." & x & " AS G" & x & ", ")) & strSel &
+            " FROM " & strFrom & " WHERE TRUE" & strWhere & If(strKey = "", "", If(blnSum, " GROUP BY " & strKey, "") & " ORDER BY " & strKey)
 
         Dim dtb As New DataTable
         Using rdr As NpgsqlDataReader = mcmd.ExecuteReader()
