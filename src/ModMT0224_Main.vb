@@ -214,8 +214,18 @@ Public Module ModMT0224_Main
     Public Sub Main()
         Dim frmMain As New mFrmMT0224
         Application.EnableVisualStyles()
-        '使用不可のフォームは Mono では Close されないため、使用可にして起動する
+        'Mono は使用不可のフォームを Close しないため、Load の中の Close（画面定義エラー）に備えて使用可で起動する
         frmMain.Enabled = True
+        'Mono は範囲画面の中で閉じたフォームではループを終えないため、範囲画面の間は使用不可にし、閉じた後でここで閉じる
+        AddHandler frmMain.Load, Sub()
+                                     If Not frmMain.IsDisposed Then frmMain.Enabled = False
+                                 End Sub
+        AddHandler frmMain.Shown, Sub()
+                                      If Not frmMain.IsDisposed Then
+                                          frmMain.Enabled = True
+                                          frmMain.Close()
+                                      End If
+                                  End Sub
         Application.Run(frmMain)
     End Sub
 
