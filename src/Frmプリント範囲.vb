@@ -407,6 +407,8 @@ Public Class Frmプリント範囲
                     End If
                 Next
                 RaiseEvent Frmプリント範囲_Out(intKey)
+                '出力の画面・ダイアログを閉じた後、キーボードを戻す
+                If Visible Then sub入力_Focus(ActiveControl)
         End Select
     End Sub
 
