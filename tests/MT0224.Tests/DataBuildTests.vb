@@ -108,7 +108,7 @@ Public Class DataBuildTests
         Dim strMsgLine As String = ""
         Dim a As String = "10,メーカーA,りんご,1,80,120,", b As String = "20,メーカーB,みかん,2,50,90,", c As String = "10,メーカーA,ぶどう,3,300,500,"
         subGo(Sub()
-                  fncCall("gFrmプリント範囲_Out", 8)
+                  frm範囲.subFkey_Press(8)
                   strMsgLine = frm範囲.CntFP.mcntFPstrMsg
               End Sub)
         Assert.Equal({"発注検討表２(MT0224)", "", "店舗,店舗名称,順位,商品,メーカー,メーカー名称,商品名称,部門,原単価,売単価,期間売上,在庫数,",
@@ -129,13 +129,13 @@ Public Class DataBuildTests
         subGo(Sub()
                   subBox("日付", "2025/01/01", "2025/01/31")
                   subBox("レポート", "1000", "99999")
-                  fncCall("gFrmプリント範囲_Out", 8)
+                  frm範囲.subFkey_Press(8)
                   blnDialog = mblnDialog
                   subRange()
-                  fncCall("gFrmプリント範囲_Out", 8)     '.csv でない名前
+                  frm範囲.subFkey_Press(8)     '.csv でない名前
                   strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
                   mstrFile = ""
-                  fncCall("gFrmプリント範囲_Out", 8)     'キャンセル
+                  frm範囲.subFkey_Press(8)     'キャンセル
                   strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
               End Sub)
         Assert.Equal({"該当するデータがありません。条件を指定し直してください。"}, mstrMsg)
