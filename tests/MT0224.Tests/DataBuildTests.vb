@@ -5,13 +5,11 @@ Imports System.Reflection
 <Collection("DB")>
 Public Class DataBuildTests
     Private ReadOnly Shift_JIS As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
-    Private mstrMsg As New List(Of String)     '答えたメッセージボックスの文
-    Private mstrFile As String = ""            'ファイル選択に答える名前（""：キャンセル）
-    Private mblnDialog As Boolean              'ファイル選択が出た
 
     Public Sub New()
         subIni_Reset()
         subData_Clear()
+        gstrFile = ""
         '店舗1：棚卸 11/30（10/01 の古い棚卸は使わない）　店舗2：棚卸なし（最初から）
         subSQL("INSERT INTO TENPO VALUES (1,'本店'),(2,'駅前店'); INSERT INTO MAKER VALUES (10,'メーカーA'),(20,'メーカーB');" &
                "INSERT INTO SYOHN (SYOHN,NAME,BUNRI,BUMON,SIIRE,MAKER,HINBAN,GENKA,BAIKA) VALUES" &
@@ -79,32 +77,11 @@ Public Class DataBuildTests
                End Sub)
     End Sub
 
-    'メッセージボックスとファイル選択（Mono の CommonDialog+DialogForm）に Timer から答える
-    Private Function fncAnswerer() As Timer
-        Dim fncFld = Function(obj As Object, typ As Type, strName As String) typ.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
-        Dim tmr As New Timer With {.Interval = 100}
-        AddHandler tmr.Tick, Sub()
-                                 For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
-                                     If frm.GetType.Name = "MessageBoxForm" Then
-                                         mstrMsg.Add(CStr(fncFld(frm, frm.GetType, "msgbox_text")))
-                                         frm.Close()
-                                     ElseIf frm.GetType.Name = "DialogForm" Then
-                                         mblnDialog = True
-                                         Dim dlg As Object = fncFld(frm, frm.GetType, "owner")
-                                         If mstrFile <> "" Then CType(fncFld(dlg, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = mstrFile
-                                         CType(fncFld(dlg, GetType(FileDialog), If(mstrFile = "", "cancelButton", "openSaveButton")), Button).PerformClick()
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-        Return tmr
-    End Function
-
     <Fact>
     Public Sub F8_WritesCsv_StoresRankedBySalesThenTotal_AndKeepsLastFolder()
         Dim strDir As String = Path.Combine(Path.GetTempPath(), "mt0224_csv_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(strDir)
-        mstrFile = Path.Combine(strDir, "発注検討表２_MT0224.csv")
+        gstrFile = Path.Combine(strDir, "発注検討表２_MT0224.csv")
         Dim strMsgLine As String = ""
         Dim a As String = "10,メーカーA,りんご,1,80,120,", b As String = "20,メーカーB,みかん,2,50,90,", c As String = "10,メーカーA,ぶどう,3,300,500,"
         subGo(Sub()
@@ -115,7 +92,7 @@ Public Class DataBuildTests
                       "1,本店,1,101," & a & "5,8,", "1,本店,2,102," & b & "3,0,", "1,本店,3,103," & c & "0,2,",
                       "2,駅前店,1,101," & a & "2,9,", "2,駅前店,2,103," & c & "2,-2,",
                       "99999,店舗合計,1,101," & a & "7,17,", "99999,店舗合計,2,102," & b & "3,0,", "99999,店舗合計,3,103," & c & "2,0,"},
-                     File.ReadAllLines(mstrFile, Shift_JIS))
+                     File.ReadAllLines(gstrFile, Shift_JIS))
         Assert.Equal("ＣＳＶファイルの作成が終了しました。", strMsgLine)
         Assert.Equal(strDir, gstrIniCSV_WRITE_PATHLast)
         Assert.Contains("<XmlCSV_WRITE_PATHLast>" & strDir & "<", File.ReadAllText(Path.Combine(gstrTestDir, "INI", "初期設定.xml"), Shift_JIS))
@@ -125,20 +102,20 @@ Public Class DataBuildTests
     Public Sub F8_NoDataMessage15WithoutDialog_BadNameMessage21_CancelMessage22()
         Dim strMsgLine As New List(Of String)
         Dim blnDialog As Boolean = True
-        mstrFile = Path.Combine(Path.GetTempPath(), "mt0224_" & Guid.NewGuid.ToString("N") & ".txt")
+        gstrFile = Path.Combine(Path.GetTempPath(), "mt0224_" & Guid.NewGuid.ToString("N") & ".txt")
         subGo(Sub()
                   subBox("日付", "2025/01/01", "2025/01/31")
                   subBox("レポート", "1000", "99999")
                   frm範囲.subFkey_Press(8)
-                  blnDialog = mblnDialog
+                  blnDialog = gblnDialog
                   subRange()
                   frm範囲.subFkey_Press(8)     '.csv でない名前
                   strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
-                  mstrFile = ""
+                  gstrFile = ""
                   frm範囲.subFkey_Press(8)     'キャンセル
                   strMsgLine.Add(frm範囲.CntFP.mcntFPstrMsg)
               End Sub)
-        Assert.Equal({"該当するデータがありません。条件を指定し直してください。"}, mstrMsg)
+        Assert.Equal({"該当するデータがありません。条件を指定し直してください。"}, glstMsg)
         Assert.False(blnDialog)
         Assert.Equal({"ファイル名が正しくありません。拡張子を確認してください。", "ファイルの書出しを中止しました。"}, strMsgLine)
     End Sub
@@ -245,8 +222,8 @@ Public Class DataBuildTests
                   End Try
               End Sub)
         Assert.Equal({False, True, False, True, False}, lst)
-        Assert.Single(mstrMsg)       '集計の失敗のみ（15 は出ない）
-        Assert.Contains("tana", mstrMsg(0))
+        Assert.Single(glstMsg)       '集計の失敗のみ（15 は出ない）
+        Assert.Contains("tana", glstMsg(0))
     End Sub
 
     <Fact>

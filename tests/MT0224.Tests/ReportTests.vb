@@ -23,22 +23,27 @@ Public Class ReportTests
         Next
     End Sub
 
-    'プログラムと同じく帳票を開く　表示（1）は２つ目のタイマーで subCheck の後に閉じる
-    Private Sub subReport_Show(ByVal intType As Integer, Optional ByVal subCheck As Action(Of mFrmRptPrint) = Nothing)
-        gFrmプリント範囲.txt日付From.Text = "2026/12/01"
-        gFrmプリント範囲.txt日付To.Text = "2026/12/31"
-        gintPrintType = intType
-        Dim frmO As New mFrmRptPrint
-        Using tmr As New Timer With {.Interval = 500}
-            AddHandler tmr.Tick, Sub()
-                                     tmr.Stop()
-                                     subCheck?.Invoke(frmO)
-                                     frmO.Close()
-                                 End Sub
-            If intType = 1 Then tmr.Start()
-            frmO.ShowDialog()
-        End Using
+    '今日の売上：店舗1 2品、店舗2 1品（頁：店舗1、店舗2、店舗合計）
+    Private Sub subSales_Add()
+        Dim strToday As String = Format(Now, "yyyyMMdd")
+        subSQL("INSERT INTO SYOHN (SYOHN, NAME, BUMON, MAKER, GENKA, BAIKA) VALUES (11, '鉛筆', 5, 10, 100, 1500), (12, 'ノート', 5, 10, 80, 120);" &
+               "INSERT INTO URIAGE (TENPO, URIDATE, SYOHN, KOSU) VALUES (1, " & strToday & ", 11, 5), (1, " & strToday & ", 12, 2), (2, " & strToday & ", 11, 1);" &
+               "INSERT INTO ZAIDATA VALUES (1, " & strToday & ", 11, 7, 8)")
     End Sub
+
+    '開いた帳票を subCheck の後に閉じる
+    Private Function fncReport_Close(ByVal subCheck As Action(Of mFrmRptPrint)) As Timer
+        Dim tmr As New Timer With {.Interval = 300}
+        AddHandler tmr.Tick, Sub()
+                                 For Each frm As mFrmRptPrint In Application.OpenForms.OfType(Of mFrmRptPrint).ToList
+                                     tmr.Stop()
+                                     subCheck(frm)
+                                     frm.Close()
+                                 Next
+                             End Sub
+        tmr.Start()
+        Return tmr
+    End Function
 
     <Fact>
     Public Sub F5_Display_PagePerStore_FirstPageLines()
@@ -46,19 +51,21 @@ Public Class ReportTests
         Dim lstPage As List(Of Integer) = Nothing
         Dim strFirst()() As String = Nothing
         Dim strTotal() As String = Nothing
+        subSales_Add()
         subRun(Sub()
-                   subMain_Add(1, 2) : subMain_Add(2, 1) : subMain_Add(gint全店情報, 2)
-                   subReport_Show(1, Sub(frm)
-                                         blnVisible = frm.Visible
-                                         lstPage = frm.mlstPage
-                                         strFirst = {frm.fnc明細_Text(gdtbMain.Rows(0)), frm.fnc明細_Text(gdtbMain.Rows(1))}
-                                         strTotal = frm.fnc明細_Text(gdtbMain.Rows(4))
-                                         frm.fncPage_Bitmap(3).Dispose()
-                                     End Sub)
+                   Using fncReport_Close(Sub(frm)
+                                             blnVisible = frm.Visible
+                                             lstPage = frm.mlstPage
+                                             strFirst = {frm.fnc明細_Text(gdtbMain.Rows(0)), frm.fnc明細_Text(gdtbMain.Rows(1))}
+                                             strTotal = frm.fnc明細_Text(gdtbMain.Rows(3))
+                                             frm.fncPage_Bitmap(3).Dispose()
+                                         End Sub)
+                       gFrmプリント範囲.subFkey_Press(5)
+                   End Using
                End Sub)
         Assert.True(blnVisible)
         Assert.Equal({0, 2, 3}, lstPage.ToArray)
-        Assert.Equal({"1", "本店", "1", "4900000000001", "10", "メーカーＡ", "商品1", "5", "100", "1,500", "49", "3", ""}, strFirst(0))
+        Assert.Equal({"1", "本店", "1", "11", "10", "メーカーＡ", "鉛筆", "5", "100", "1,500", "5", "3", ""}, strFirst(0))
         Assert.Equal("2", strFirst(1)(2))
         Assert.Equal("店舗合計", strTotal(1))
     End Sub
@@ -67,11 +74,14 @@ Public Class ReportTests
     Public Sub F6_Print_ToStandInPrinter_WritesPdfOfThePages()
         Dim strDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim datStart As Date = Now.AddSeconds(-2)
+        Dim strMsg As String = ""
+        subSales_Add()
         subRun(Sub()
-                   subMain_Add(1, 2) : subMain_Add(2, 1)
                    gstrPrinterNm = "PDF"
-                   subReport_Show(2)
+                   gFrmプリント範囲.subFkey_Press(6)
+                   strMsg = gFrmプリント範囲.CntFP.mcntFPstrMsg
                End Sub)
+        Assert.Equal("印字が終了しました。", strMsg)
         'CUPS が ~/PDF に書くまで待つ
         Dim strFile As String = Nothing
         For i As Integer = 1 To 60
@@ -83,19 +93,25 @@ Public Class ReportTests
         Next
         Assert.NotNull(strFile)
         Threading.Thread.Sleep(500)
-        Assert.Equal(2, PdfReader.Open(strFile, PdfDocumentOpenMode.Import).PageCount)
+        Assert.Equal(3, PdfReader.Open(strFile, PdfDocumentOpenMode.Import).PageCount)
     End Sub
 
     <Fact>
-    Public Sub F7_Pdf_WritesOnePagePerReportPage()
+    Public Sub F7_Pdf_WritesOnePagePerReportPage_CancelWritesNothing()
         Dim strFile As String = Path.Combine(Path.GetTempPath(), "MT0224_ReportTests.PDF")
         File.Delete(strFile)
+        subSales_Add()
         subRun(Sub()
-                   subMain_Add(1, 2) : subMain_Add(gint全店情報, 1)
-                   gobjCommDB.mstrCSV_Write_File_Name = strFile
-                   subReport_Show(3)
+                   Using fncAnswerer()
+                       gstrFile = ""
+                       gFrmプリント範囲.subFkey_Press(7)
+                       Assert.True(gblnDialog)
+                       Assert.False(File.Exists(strFile))
+                       gstrFile = strFile
+                       gFrmプリント範囲.subFkey_Press(7)
+                   End Using
                End Sub)
-        Assert.Equal(2, PdfReader.Open(strFile, PdfDocumentOpenMode.Import).PageCount)
+        Assert.Equal(3, PdfReader.Open(strFile, PdfDocumentOpenMode.Import).PageCount)
     End Sub
 
     <Fact>
@@ -105,15 +121,16 @@ Public Class ReportTests
         Dim strAfterCancel As String = Nothing
         subRun(Sub()
                    For Each blnOK As Boolean In {False, True}
-                       Dim frm As New FrmMT0224_設定
                        Using tmr As New Timer With {.Interval = 300}
                            AddHandler tmr.Tick, Sub()
-                                                    tmr.Stop()
-                                                    frm.cmbプリンター.SelectedItem = "PDF"
-                                                    If blnOK Then frm.btnOK.PerformClick() Else frm.btnCancel.PerformClick()
+                                                    For Each frm As FrmMT0224_設定 In Application.OpenForms.OfType(Of FrmMT0224_設定).ToList
+                                                        tmr.Stop()
+                                                        frm.cmbプリンター.SelectedItem = "PDF"
+                                                        If blnOK Then frm.btnOK.PerformClick() Else frm.btnCancel.PerformClick()
+                                                    Next
                                                 End Sub
                            tmr.Start()
-                           frm.ShowDialog()
+                           gFrmプリント範囲.subFkey_Press(17)
                        End Using
                        If Not blnOK Then strAfterCancel = gstrPrinterNm & "|" & File.ReadAllText(strDef).Contains(">PDF<")
                    Next

@@ -85,6 +85,33 @@ Public Module TestHelper
         End If
     End Sub
 
+    Public glstMsg As New List(Of String)     '答えたメッセージボックスの文
+    Public gstrFile As String = ""            'ファイル選択に答える名前（""：キャンセル）
+    Public gblnDialog As Boolean              'ファイル選択が出た
+
+    'メッセージボックスとファイル選択（Mono の CommonDialog+DialogForm）に Timer から答える
+    Public Function fncAnswerer() As Timer
+        glstMsg.Clear()
+        gblnDialog = False
+        Dim fncFld = Function(obj As Object, typ As Type, strName As String) typ.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
+                                     If frm.GetType.Name = "MessageBoxForm" Then
+                                         glstMsg.Add(CStr(fncFld(frm, frm.GetType, "msgbox_text")))
+                                         frm.Close()
+                                     ElseIf frm.GetType.Name = "DialogForm" Then
+                                         gblnDialog = True
+                                         Dim dlg As Object = fncFld(frm, frm.GetType, "owner")
+                                         If gstrFile <> "" Then CType(fncFld(dlg, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = gstrFile
+                                         CType(fncFld(dlg, GetType(FileDialog), If(gstrFile = "", "cancelButton", "openSaveButton")), Button).PerformClick()
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+        Return tmr
+    End Function
+
     '画面の処理を進める
     Public Sub subDoEvents(Optional ByVal intMs As Integer = 200)
         Dim dat As Date = Now.AddMilliseconds(intMs)
