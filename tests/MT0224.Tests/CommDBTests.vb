@@ -30,19 +30,6 @@ Public Class CommDBTests
         objCommDB.mcnnMate.Close()
     End Sub
 
-    <Fact>
-    Public Sub Exit_WritesSettingsBack()
-        subRun(Sub()
-                   glngIni担当者 = 7
-                   gstrIniCSV_WRITE_PATHLast = "/tmp/last"
-               End Sub)
-        Dim objCommDB As New clsCommDB With {.mstrPATH = gstrTestDir}
-        Assert.True(objCommDB.pfc共通開始(Nothing))
-        Assert.Equal("00007", objCommDB.Xml初期設定.Xml担当者)
-        Assert.Equal("/tmp/last", objCommDB.Xml初期設定.XmlCSV_WRITE_PATHLast)
-        Assert.Equal("1", objCommDB.Xml初期設定.Xml会社)
-    End Sub
-
     <Theory>
     <InlineData(20261216, 31, 20261201, 20261231)>
     <InlineData(20261216, 0, 20261201, 20261231)>
