@@ -42,7 +42,7 @@ Public Class FrmMT0224_設定
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        Dim strFile As String = gstrAPL_PATH + "\INI\MT0224_発注検討表２.xml"
+        Dim strFile As String = gstrAPL_PATH + gFrmプリント範囲.mstr画面定義_File
         Dim serializer As New XmlSerializer(GetType(mFrmMT0224.XmlData))
         Dim Shift_JIS As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
         Dim udtXml As mFrmMT0224.XmlData

@@ -188,9 +188,14 @@ Public Class Frm集計明細
             blnSum = True
         End If
 
-        '店舗条件（全店コードのワークは店舗条件なし）
+        '店舗条件（全店コードのワークは店舗条件なし、ワークの全店コードの行も残す）
         If gPara基本(3).blnWhereFlag And Not (gblnTanaJanFlag And gblnAllTenpoOnly) Then
-            strWhere = strWhere & fnc範囲条件("S.TENPO", 3, mblnTenpoFree, mudtTENPO_SET)
+            Dim strTenpo As String = fnc範囲条件("S.TENPO", 3, mblnTenpoFree, mudtTENPO_SET)
+            If gblnTanaJanFlag Then
+                strTenpo = " AND (S.TENPO = @zen OR TRUE" & strTenpo & ")"
+                fncPara("zen", gint全店情報)
+            End If
+            strWhere = strWhere & strTenpo
         End If
         '商品マスターの属性
         strWhere = strWhere & fnc範囲条件("P.DAIBUNRI", 4, False, Nothing)

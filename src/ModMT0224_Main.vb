@@ -76,7 +76,6 @@ Public Module ModMT0224_Main
     Public gint締日 As Integer
     Public gint処理タイプ As Integer
     Public gHeaderTitle As String = ""
-    Public gstrName As String = ""
     Public gstrPrinterNm As String = ""
     Public gintPrintType As Integer            '1:表示 2:即印字 3:PDF
     Public gblnItemTenpo As Boolean            '個別店舗

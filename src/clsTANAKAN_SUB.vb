@@ -9,12 +9,12 @@ Namespace clsTANAKAN_SUB
         Public mintTENPO As Integer
         Public mintTNMTNO As Integer
 
-        '端末の行を dtb の（店舗、商品）で入替　blnImp=True:全店コードの行 False:店舗別の行
+        '端末の行を dtb の（店舗、商品）で入替　blnImp=True:全店コードの行 False:全ての行（店舗別＋全店）
         Public Function FncMain_To_TANAKAN_SET_GO(ByVal dtb As DataTable, ByVal blnImp As Boolean) As Boolean
             Dim lstTenpo As New List(Of Integer)
             Dim lstSyohn As New List(Of Long)
             For Each dRow As DataRow In dtb.Rows
-                If (CInt(dRow("TENPO")) = gint全店情報) = blnImp Then
+                If blnImp = False OrElse CInt(dRow("TENPO")) = gint全店情報 Then
                     lstTenpo.Add(CInt(dRow("TENPO")))
                     lstSyohn.Add(CLng(dRow("SYOHN")))
                 End If

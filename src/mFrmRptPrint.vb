@@ -76,8 +76,8 @@ Public Class mFrmRptPrint
             Case 2  '即印字　プリンター：設定画面 → 初期設定 → 既定
                 If Len(Trim(gstrPrinterNm)) > 0 Then
                     mobjDoc.PrinterSettings.PrinterName = gstrPrinterNm
-                ElseIf Len(Trim(gobjCommDB.Xml初期設定.Xmlプリンター)) > 0 Then
-                    mobjDoc.PrinterSettings.PrinterName = gobjCommDB.Xml初期設定.Xmlプリンター
+                ElseIf Len(Trim(gstrIniプリンター)) > 0 Then
+                    mobjDoc.PrinterSettings.PrinterName = gstrIniプリンター
                 End If
                 subPage_Settings()
                 mobjDoc.Print()
@@ -88,17 +88,9 @@ Public Class mFrmRptPrint
         End Select
     End Sub
 
-    'Ａ４横
+    'Ａ４横　Mono の横向きは１頁目にしか効かないため、プレビューと同じ横長の用紙にする
     Private Sub subPage_Settings()
-        With mobjDoc.DefaultPageSettings
-            For Each objSize As PaperSize In mobjDoc.PrinterSettings.PaperSizes
-                If objSize.Kind = PaperKind.A4 Then
-                    .PaperSize = objSize
-                    Exit For
-                End If
-            Next
-            .Landscape = True
-        End With
+        mobjDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mint幅, mint高)
     End Sub
 
     '頁割り：店舗が替わる時と１頁の行数を超える時に改頁　戻値：頁数

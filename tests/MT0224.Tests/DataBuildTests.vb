@@ -187,7 +187,11 @@ Public Class DataBuildTests
 
     <Fact>
     Public Sub Filters_StockRange_AndZeroSalesExcluded()
+        '104：店舗1 在庫8、店舗2 在庫-4（売上4）　0～5 では店舗合計の行だけ残る
+        subSQL("INSERT INTO SYOHN (SYOHN,NAME,BUMON,MAKER,GENKA,BAIKA) VALUES (104,'テスト品',10,501,50,90);" &
+               "INSERT INTO TANA VALUES (1,20261130,104,8); INSERT INTO URIAGE (TENPO,URIDATE,SYOHN,KOSU) VALUES (2,20261210,104,4)")
         Dim lst As New List(Of String)
+        Dim str合計 As String = ""
         subGo(Sub()
                   For Each strCase As String In {"0,5,False", "-5,5,False", "-100,99999,True"}
                       Dim s() As String = strCase.Split(","c)
@@ -195,11 +199,13 @@ Public Class DataBuildTests
                       frm範囲.chk2_1.Checked = CBool(s(2))
                       fncBuild()
                       lst.Add(fncRows())
+                      If s(0) = "0" Then str合計 = fncRows(True).Split(" "c).First(Function(x) x.StartsWith("99999:104="))
                   Next
               End Sub)
-        Assert.Equal({"1:102=3/0 1:103=0/2 99999:102=3/0 99999:103=2/0",
-                      "1:102=3/0 1:103=0/2 2:103=2/-2 99999:102=3/0 99999:103=2/0",
-                      "1:101=5/8 1:102=3/0 2:101=2/9 2:103=2/-2 99999:101=7/17 99999:102=3/0 99999:103=2/0"}, lst)
+        Assert.Equal("99999:104=4/4;テスト品/10/50/90/501", str合計)
+        Assert.Equal({"1:102=3/0 1:103=0/2 99999:104=4/4 99999:102=3/0 99999:103=2/0",
+                      "1:102=3/0 1:103=0/2 2:104=4/-4 2:103=2/-2 99999:104=4/4 99999:102=3/0 99999:103=2/0",
+                      "1:101=5/8 1:102=3/0 2:104=4/-4 2:101=2/9 2:103=2/-2 99999:101=7/17 99999:104=4/4 99999:102=3/0 99999:103=2/0"}, lst)
     End Sub
 
     <Fact>
@@ -240,6 +246,6 @@ Public Class DataBuildTests
                       subSQL("INSERT INTO URIAGE (TENPO,URIDATE,SYOHN,KOSU) VALUES (1, 20261211, 1997, 1)")
                   Next
               End Sub)
-        Assert.Equal({"2999;1999;99999:1996=2/-2;P1996/5/1/2/20;りんご", "3001;0;99999:1997=1/-1;P1997/5/1/2/20;りんご"}, lst)
+        Assert.Equal({"2999;2999;99999:1996=2/-2;P1996/5/1/2/20;りんご", "3001;0;99999:1997=1/-1;P1997/5/1/2/20;りんご"}, lst)
     End Sub
 End Class
