@@ -93,7 +93,10 @@ Public Class ReportTests
         Next
         Assert.NotNull(strFile)
         Threading.Thread.Sleep(500)
-        Assert.Equal(3, PdfReader.Open(strFile, PdfDocumentOpenMode.Import).PageCount)
+        '各頁の図の置き方：cm の先頭が 0 なら 90 度回った頁
+        Dim lst回転 = PdfReader.Open(strFile, PdfDocumentOpenMode.Import).Pages.Cast(Of PdfPage).Select(
+            Function(p) PdfSharp.Pdf.Content.ContentReader.ReadContent(p).OfType(Of PdfSharp.Pdf.Content.Objects.COperator).Any(Function(o) o.OpCode.Name = "cm" AndAlso o.Operands(0).ToString = "0"))
+        Assert.Equal({False, False, False}, lst回転)
     End Sub
 
     <Fact>
