@@ -63,8 +63,7 @@ Public Class mFrmRptPrint
         lbl頁.SetBounds(290, 12, 200, 20)
         pnl.Controls.AddRange(New Control() {btn閉じる, btn前頁, btn次頁, lbl頁})
         mobjPreview = New PrintPreviewControl With {.Dock = DockStyle.Fill, .AutoZoom = True, .Rows = 1, .Columns = 1}
-        'Mono のプレビューは横向きを無視するため、横長の用紙にする
-        mobjDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mint幅, mint高)
+        subPage_Settings()
         mobjPreview.Document = mobjDoc
         Me.Controls.Add(mobjPreview)
         Me.Controls.Add(pnl)
@@ -88,7 +87,7 @@ Public Class mFrmRptPrint
         End Select
     End Sub
 
-    'Ａ４横　Mono の横向きは１頁目にしか効かないため、プレビューと同じ横長の用紙にする
+    'Ａ４横　Mono はプレビューで横向きを無視し、印刷では１頁目にしか効かせないため、横長の用紙にする
     Private Sub subPage_Settings()
         mobjDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mint幅, mint高)
     End Sub
