@@ -1391,7 +1391,7 @@ Public Class mFrmMT0224
         Dim iJor As Integer
         iMAX = gdtbMain.Rows.Count - 1
         '順位をセット
-        iBTENPO = 0
+        iBTENPO = -1        '店舗コード 0 の先頭行も 1 位から
         For iCnt = 0 To iMAX
             dROW = gdtbMain.Rows(iCnt)
             '順位セット
@@ -1427,7 +1427,7 @@ Public Class mFrmMT0224
                 blnFlag = False
             End If
         End With
-        Return True
+        Return blnFlag
 
     End Function
     ''' <summary>
@@ -2210,7 +2210,7 @@ Public Class mFrmMT0224
 
             If iTenpoLoop < 2000 Then
                 '在庫集計（棚卸No付き）
-                FncTANAKAN_SUB_Syori()
+                blnFlag = FncTANAKAN_SUB_Syori()
                 ' This branch runs the stock detail with the stocktake-number flag on and feeds
                 ' the results as type 10. The other branch uses request 68 and type 11. Both only
                 ' update existing rows.
