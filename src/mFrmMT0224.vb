@@ -673,130 +673,127 @@ Public Class mFrmMT0224
     ''' per box (flag, X, Y, caption) for eight boxes.
     ''' </summary>
     Private Sub subチェックボックス定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intLoopC As Integer = intI
-        gudtチェックボックス項目Data(intLoopC).mintFlag = CInt(strData(1))
-        gudtチェックボックス項目Data(intLoopC).mstrGbxNm = strData(2)
-        gudtチェックボックス項目Data(intLoopC).mintLocationX = CInt(strData(3))
-        gudtチェックボックス項目Data(intLoopC).mintLocationY = CInt(strData(4))
-        gudtチェックボックス項目Data(intLoopC).mintSizeWidth = CInt(strData(5))
-        gudtチェックボックス項目Data(intLoopC).mintSizeHeight = CInt(strData(6))
+        gudtチェックボックス項目Data(intI).mintFlag = CInt(strData(1))
+        gudtチェックボックス項目Data(intI).mstrGbxNm = strData(2)
+        gudtチェックボックス項目Data(intI).mintLocationX = CInt(strData(3))
+        gudtチェックボックス項目Data(intI).mintLocationY = CInt(strData(4))
+        gudtチェックボックス項目Data(intI).mintSizeWidth = CInt(strData(5))
+        gudtチェックボックス項目Data(intI).mintSizeHeight = CInt(strData(6))
         ' Flags are "0" or "1" text. CBool reads "1" as True and "0" as False, and any non-numeric
         ' text throws.
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm1Flag = CBool(strData(7))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm1_X = CInt(strData(8))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm1_Y = CInt(strData(9))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm1 = strData(10).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm2Flag = CBool(strData(11))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm2_X = CInt(strData(12))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm2_Y = CInt(strData(13))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm2 = strData(14).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm3Flag = CBool(strData(15))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm3_X = CInt(strData(16))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm3_Y = CInt(strData(17))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm3 = strData(18).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm4Flag = CBool(strData(19))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm4_X = CInt(strData(20))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm4_Y = CInt(strData(21))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm4 = strData(22).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm5Flag = CBool(strData(23))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm5_X = CInt(strData(24))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm5_Y = CInt(strData(25))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm5 = strData(26).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm6Flag = CBool(strData(27))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm6_X = CInt(strData(28))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm6_Y = CInt(strData(29))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm6 = strData(30).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm7Flag = CBool(strData(31))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm7_X = CInt(strData(32))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm7_Y = CInt(strData(33))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm7 = strData(34).Trim
-        gudtチェックボックス項目Data(intLoopC).mblnchkNm8Flag = CBool(strData(35))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm8_X = CInt(strData(36))
-        gudtチェックボックス項目Data(intLoopC).mintchkNm8_Y = CInt(strData(37))
-        gudtチェックボックス項目Data(intLoopC).mstrchkNm8 = strData(38).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm1Flag = CBool(strData(7))
+        gudtチェックボックス項目Data(intI).mintchkNm1_X = CInt(strData(8))
+        gudtチェックボックス項目Data(intI).mintchkNm1_Y = CInt(strData(9))
+        gudtチェックボックス項目Data(intI).mstrchkNm1 = strData(10).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm2Flag = CBool(strData(11))
+        gudtチェックボックス項目Data(intI).mintchkNm2_X = CInt(strData(12))
+        gudtチェックボックス項目Data(intI).mintchkNm2_Y = CInt(strData(13))
+        gudtチェックボックス項目Data(intI).mstrchkNm2 = strData(14).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm3Flag = CBool(strData(15))
+        gudtチェックボックス項目Data(intI).mintchkNm3_X = CInt(strData(16))
+        gudtチェックボックス項目Data(intI).mintchkNm3_Y = CInt(strData(17))
+        gudtチェックボックス項目Data(intI).mstrchkNm3 = strData(18).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm4Flag = CBool(strData(19))
+        gudtチェックボックス項目Data(intI).mintchkNm4_X = CInt(strData(20))
+        gudtチェックボックス項目Data(intI).mintchkNm4_Y = CInt(strData(21))
+        gudtチェックボックス項目Data(intI).mstrchkNm4 = strData(22).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm5Flag = CBool(strData(23))
+        gudtチェックボックス項目Data(intI).mintchkNm5_X = CInt(strData(24))
+        gudtチェックボックス項目Data(intI).mintchkNm5_Y = CInt(strData(25))
+        gudtチェックボックス項目Data(intI).mstrchkNm5 = strData(26).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm6Flag = CBool(strData(27))
+        gudtチェックボックス項目Data(intI).mintchkNm6_X = CInt(strData(28))
+        gudtチェックボックス項目Data(intI).mintchkNm6_Y = CInt(strData(29))
+        gudtチェックボックス項目Data(intI).mstrchkNm6 = strData(30).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm7Flag = CBool(strData(31))
+        gudtチェックボックス項目Data(intI).mintchkNm7_X = CInt(strData(32))
+        gudtチェックボックス項目Data(intI).mintchkNm7_Y = CInt(strData(33))
+        gudtチェックボックス項目Data(intI).mstrchkNm7 = strData(34).Trim
+        gudtチェックボックス項目Data(intI).mblnchkNm8Flag = CBool(strData(35))
+        gudtチェックボックス項目Data(intI).mintchkNm8_X = CInt(strData(36))
+        gudtチェックボックス項目Data(intI).mintchkNm8_Y = CInt(strData(37))
+        gudtチェックボックス項目Data(intI).mstrchkNm8 = strData(38).Trim
     End Sub
     ''' <summary>
     ''' Same field layout as the check box rows.
     ''' </summary>
     Private Sub subラジオボックス定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intLoopC As Integer = intI
-        gudtラジオボックス項目Data(intLoopC).mintFlag = CInt(strData(1))
-        gudtラジオボックス項目Data(intLoopC).mstrGbxNm = strData(2)
-        gudtラジオボックス項目Data(intLoopC).mintLocationX = CInt(strData(3))
-        gudtラジオボックス項目Data(intLoopC).mintLocationY = CInt(strData(4))
-        gudtラジオボックス項目Data(intLoopC).mintSizeWidth = CInt(strData(5))
-        gudtラジオボックス項目Data(intLoopC).mintSizeHeight = CInt(strData(6))
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm1Flag = CBool(strData(7))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm1_X = CInt(strData(8))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm1_Y = CInt(strData(9))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm1 = strData(10).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm2Flag = CBool(strData(11))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm2_X = CInt(strData(12))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm2_Y = CInt(strData(13))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm2 = strData(14).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm3Flag = CBool(strData(15))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm3_X = CInt(strData(16))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm3_Y = CInt(strData(17))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm3 = strData(18).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm4Flag = CBool(strData(19))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm4_X = CInt(strData(20))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm4_Y = CInt(strData(21))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm4 = strData(22).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm5Flag = CBool(strData(23))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm5_X = CInt(strData(24))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm5_Y = CInt(strData(25))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm5 = strData(26).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm6Flag = CBool(strData(27))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm6_X = CInt(strData(28))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm6_Y = CInt(strData(29))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm6 = strData(30).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm7Flag = CBool(strData(31))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm7_X = CInt(strData(32))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm7_Y = CInt(strData(33))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm7 = strData(34).Trim
-        gudtラジオボックス項目Data(intLoopC).mblnchkNm8Flag = CBool(strData(35))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm8_X = CInt(strData(36))
-        gudtラジオボックス項目Data(intLoopC).mintchkNm8_Y = CInt(strData(37))
-        gudtラジオボックス項目Data(intLoopC).mstrchkNm8 = strData(38).Trim
+        gudtラジオボックス項目Data(intI).mintFlag = CInt(strData(1))
+        gudtラジオボックス項目Data(intI).mstrGbxNm = strData(2)
+        gudtラジオボックス項目Data(intI).mintLocationX = CInt(strData(3))
+        gudtラジオボックス項目Data(intI).mintLocationY = CInt(strData(4))
+        gudtラジオボックス項目Data(intI).mintSizeWidth = CInt(strData(5))
+        gudtラジオボックス項目Data(intI).mintSizeHeight = CInt(strData(6))
+        gudtラジオボックス項目Data(intI).mblnchkNm1Flag = CBool(strData(7))
+        gudtラジオボックス項目Data(intI).mintchkNm1_X = CInt(strData(8))
+        gudtラジオボックス項目Data(intI).mintchkNm1_Y = CInt(strData(9))
+        gudtラジオボックス項目Data(intI).mstrchkNm1 = strData(10).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm2Flag = CBool(strData(11))
+        gudtラジオボックス項目Data(intI).mintchkNm2_X = CInt(strData(12))
+        gudtラジオボックス項目Data(intI).mintchkNm2_Y = CInt(strData(13))
+        gudtラジオボックス項目Data(intI).mstrchkNm2 = strData(14).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm3Flag = CBool(strData(15))
+        gudtラジオボックス項目Data(intI).mintchkNm3_X = CInt(strData(16))
+        gudtラジオボックス項目Data(intI).mintchkNm3_Y = CInt(strData(17))
+        gudtラジオボックス項目Data(intI).mstrchkNm3 = strData(18).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm4Flag = CBool(strData(19))
+        gudtラジオボックス項目Data(intI).mintchkNm4_X = CInt(strData(20))
+        gudtラジオボックス項目Data(intI).mintchkNm4_Y = CInt(strData(21))
+        gudtラジオボックス項目Data(intI).mstrchkNm4 = strData(22).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm5Flag = CBool(strData(23))
+        gudtラジオボックス項目Data(intI).mintchkNm5_X = CInt(strData(24))
+        gudtラジオボックス項目Data(intI).mintchkNm5_Y = CInt(strData(25))
+        gudtラジオボックス項目Data(intI).mstrchkNm5 = strData(26).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm6Flag = CBool(strData(27))
+        gudtラジオボックス項目Data(intI).mintchkNm6_X = CInt(strData(28))
+        gudtラジオボックス項目Data(intI).mintchkNm6_Y = CInt(strData(29))
+        gudtラジオボックス項目Data(intI).mstrchkNm6 = strData(30).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm7Flag = CBool(strData(31))
+        gudtラジオボックス項目Data(intI).mintchkNm7_X = CInt(strData(32))
+        gudtラジオボックス項目Data(intI).mintchkNm7_Y = CInt(strData(33))
+        gudtラジオボックス項目Data(intI).mstrchkNm7 = strData(34).Trim
+        gudtラジオボックス項目Data(intI).mblnchkNm8Flag = CBool(strData(35))
+        gudtラジオボックス項目Data(intI).mintchkNm8_X = CInt(strData(36))
+        gudtラジオボックス項目Data(intI).mintchkNm8_Y = CInt(strData(37))
+        gudtラジオボックス項目Data(intI).mstrchkNm8 = strData(38).Trim
     End Sub
 
     ''' <summary>
     ''' Needs at least 19 fields. Positions 13 and 14 are the default From/To.
     ''' </summary>
     Private Sub sub各項目定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intLoopC As Integer = intI
-        gudt項目Data(intLoopC).mstrName = strData(1)
-        gudt項目Data(intLoopC).mintFlag = CInt(strData(2))
-        gudt項目Data(intLoopC).mintKey = CInt(strData(3))
-        gudt項目Data(intLoopC).mintPosX = CInt(strData(4))
-        gudt項目Data(intLoopC).mintPosY = CInt(strData(5))
-        gudt項目Data(intLoopC).mintIndex = CInt(strData(6))
-        gudt項目Data(intLoopC).mintTabStop = CInt(strData(7))
-        gudt項目Data(intLoopC).mintHome = CInt(strData(8))
-        gudt項目Data(intLoopC).mintOrder = CInt(strData(9))
-        gudt項目Data(intLoopC).mintNoteFlag = CInt(strData(10))
-        gudt項目Data(intLoopC).mstrNoteContents = strData(11)
+        gudt項目Data(intI).mstrName = strData(1)
+        gudt項目Data(intI).mintFlag = CInt(strData(2))
+        gudt項目Data(intI).mintKey = CInt(strData(3))
+        gudt項目Data(intI).mintPosX = CInt(strData(4))
+        gudt項目Data(intI).mintPosY = CInt(strData(5))
+        gudt項目Data(intI).mintIndex = CInt(strData(6))
+        gudt項目Data(intI).mintTabStop = CInt(strData(7))
+        gudt項目Data(intI).mintHome = CInt(strData(8))
+        gudt項目Data(intI).mintOrder = CInt(strData(9))
+        gudt項目Data(intI).mintNoteFlag = CInt(strData(10))
+        gudt項目Data(intI).mstrNoteContents = strData(11)
         ' The To box is used only for items with flag 1. Every other flag is forced to
         ' single-value entry.
-        If gudt項目Data(intLoopC).mintFlag = 1 Then
-            gudt項目Data(intLoopC).mintToTxtFlag = CInt(strData(12))
+        If gudt項目Data(intI).mintFlag = 1 Then
+            gudt項目Data(intI).mintToTxtFlag = CInt(strData(12))
         Else
-            gudt項目Data(intLoopC).mintToTxtFlag = 0
+            gudt項目Data(intI).mintToTxtFlag = 0
         End If
         ' Part number bounds stay text because they are alphanumeric. Every other bound must parse
         ' as a Long, so a blank field throws.
         If intI = 16 Then
-            gudt項目Data(intLoopC).mstrInitFrom = strData(13)
-            gudt項目Data(intLoopC).mstrInitTo = strData(14).Trim
+            gudt項目Data(intI).mstrInitFrom = strData(13)
+            gudt項目Data(intI).mstrInitTo = strData(14).Trim
         Else
-            gudt項目Data(intLoopC).mlngInitFrom = CLng(strData(13))
-            gudt項目Data(intLoopC).mlngInitTo = CLng(strData(14))
+            gudt項目Data(intI).mlngInitFrom = CLng(strData(13))
+            gudt項目Data(intI).mlngInitTo = CLng(strData(14))
         End If
 
-        gudt項目Data(intLoopC).mintNnsMaxByte = CInt(strData(15))
-        gudt項目Data(intLoopC).mintCopyFlag = CInt(strData(16))
-        gudt項目Data(intLoopC).mstrMemo1 = strData(17)
-        gudt項目Data(intLoopC).mstrMemo2 = strData(18)
+        gudt項目Data(intI).mintNnsMaxByte = CInt(strData(15))
+        gudt項目Data(intI).mintCopyFlag = CInt(strData(16))
+        gudt項目Data(intI).mstrMemo1 = strData(17)
+        gudt項目Data(intI).mstrMemo2 = strData(18)
     End Sub
     ''' <summary>
     ''' Fills command slots 1 to 5 from the comma-separated command line in order. Extra fields are
@@ -824,37 +821,36 @@ Public Class mFrmMT0224
     ''' header A.
     ''' </summary>
     Private Sub sub帳票ヘッダー項目定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intLoopC As Integer = intI
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm1 = strData(1)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm2 = strData(2)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm3 = strData(3)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm4 = strData(4)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm5 = strData(5)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm6 = strData(6)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm7 = strData(7)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm8 = strData(8)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm9 = strData(9)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm10 = strData(10)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm11 = strData(11)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm12 = strData(12)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm13 = strData(13)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm14 = strData(14)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm15 = strData(15)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm16 = strData(16)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm17 = strData(17)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm18 = strData(18)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm19 = strData(19)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm20 = strData(20)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm21 = strData(21)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm22 = strData(22)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm23 = strData(23)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm24 = strData(24)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm25 = strData(25)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm26 = strData(26)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm27 = strData(27)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm28 = strData(28)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm29 = strData(29)
-        gudt帳票ヘッダー項目Data(intLoopC).mstrHeaderNm30 = strData(30)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm1 = strData(1)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm2 = strData(2)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm3 = strData(3)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm4 = strData(4)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm5 = strData(5)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm6 = strData(6)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm7 = strData(7)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm8 = strData(8)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm9 = strData(9)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm10 = strData(10)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm11 = strData(11)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm12 = strData(12)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm13 = strData(13)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm14 = strData(14)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm15 = strData(15)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm16 = strData(16)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm17 = strData(17)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm18 = strData(18)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm19 = strData(19)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm20 = strData(20)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm21 = strData(21)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm22 = strData(22)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm23 = strData(23)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm24 = strData(24)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm25 = strData(25)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm26 = strData(26)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm27 = strData(27)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm28 = strData(28)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm29 = strData(29)
+        gudt帳票ヘッダー項目Data(intI).mstrHeaderNm30 = strData(30)
 
     End Sub
 
@@ -1014,7 +1010,6 @@ Public Class mFrmMT0224
     ''' Each status shows its own message.
     ''' </summary>
     Private Sub subＣＳＶ書出処理()
-        Dim strFile_Name As String
         Dim intWrite_Status As Integer
 
         With gobjCommDB
@@ -1037,7 +1032,6 @@ Public Class mFrmMT0224
         gobjCommDB.mstrCSV_Write_Filter = "CSVファイル(*.csv)|*.CSV"
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"
         gobjCommDB.pfcCSV_Write_Main()
-        strFile_Name = gobjCommDB.mstrCSV_Write_File_Name
         intWrite_Status = gobjCommDB.mintCSV_Write_Status
         If intWrite_Status = 0 Then     'OK
             With gobjCommDB
@@ -1087,9 +1081,8 @@ Public Class mFrmMT0224
     End Sub
     Private Function fncCSV_Write_Head() As Boolean
         Dim strTitle1 As String = gHeaderTitle
-        Dim strTitle2 As String = gstrPGMID
         strTitle1 = Replace(Replace(strTitle1, "　", ""), " ", "")
-        strTitle1 = strTitle1 & "(" & strTitle2 & ")" & vbNewLine
+        strTitle1 = strTitle1 & "(" & gstrPGMID & ")" & vbNewLine
         ' The first line is the title with spaces removed and the program ID in brackets.
         If gobjCommDB.pfcCSV_Write_Item(gstrPGMID, False, strTitle1) = True Then
             'タイトル行の書き込み
@@ -1237,7 +1230,6 @@ Public Class mFrmMT0224
                 Case 10, 11
                     iMAX = .gudtOutTable_1.Rows.Count
                     For iCnt = 0 To iMAX - 1
-                        ROW41 = .gudtOutTable_1.Rows(iCnt)
                         subRowData_Syori(intType, .gudtOutTable_1.Rows(iCnt))
                     Next
             End Select
@@ -2028,7 +2020,6 @@ Public Class mFrmMT0224
         gobjCommDB.mstrCSV_Write_Filter = "PDFファイル(*.pdf)|*.PDF"
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
-        Dim strFile_Name As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intWrite_Status As Integer = gobjCommDB.mintCSV_Write_Status
         If intWrite_Status = 0 Then     'OK
             With gobjCommDB
