@@ -139,7 +139,7 @@ Public Class Frm集計明細
             If gblnTanaJanFlag Then
                 strFrom = "TANAKAN S JOIN SYOHN P ON P.SYOHN = S.SYOHN"
                 strWhere = " AND S.KAISYA = @kaisya AND S.TNTENPO = @tntenpo AND S.TNMTNO = @tnmtno"
-                fncPara("kaisya", gintIni会社) : fncPara("tntenpo", gintIni店舗) : fncPara("tnmtno", gintIni端末)
+                subPara_Add("kaisya", gintIni会社) : subPara_Add("tntenpo", gintIni店舗) : subPara_Add("tnmtno", gintIni端末)
             Else
                 strFrom = "(SELECT TENPO.TENPO, SYOHN.SYOHN FROM TENPO, SYOHN) S JOIN SYOHN P ON P.SYOHN = S.SYOHN"
             End If
@@ -147,26 +147,26 @@ Public Class Frm集計明細
             '実績（51:売上数 41:在庫数）を１つの表にして集計
             Dim strPart As New List(Of String)
             Dim strTD As String = "CASE WHEN @tdate <> 0 THEN @tdate ELSE COALESCE(TD.TANADATE, 0) END"
-            fncPara("tdate", gintTanaDate)
+            subPara_Add("tdate", gintTanaDate)
             If gPara取得(51).blnGetFlag Then
                 Dim strDate As String = ""
                 If gPara基本(1).blnWhereFlag Then
                     strDate = " AND U.URIDATE BETWEEN @d1 AND @d2"
-                    fncPara("d1", CInt(gPara基本(1).lngFrom)) : fncPara("d2", CInt(gPara基本(1).lngTo))
+                    subPara_Add("d1", CInt(gPara基本(1).lngFrom)) : subPara_Add("d2", CInt(gPara基本(1).lngTo))
                 End If
                 strPart.Add("SELECT U.TENPO, U.SYOHN, U.KOSU, 0 FROM URIAGE U WHERE TRUE" & strDate & fnc売上条件())
             End If
             If gPara取得(41).blnGetFlag Then
                 If gPara取得(1).blnGetFlag Then     '棚卸数
                     strPart.Add("SELECT T.TENPO, T.SYOHN, 0, @k1 * T.KOSU FROM TANA T LEFT JOIN TD ON TD.TENPO = T.TENPO WHERE T.TANADATE = " & strTD)
-                    fncPara("k1", gPara取得(1).intTotal41)
+                    subPara_Add("k1", gPara取得(1).intTotal41)
                 End If
                 '仕入・移動入・移動出・調整（ZAIDATA.KBN）
                 Dim strCase As String = ""
                 For k As Integer = 7 To 10
                     If gPara取得(k).blnGetFlag Then
                         strCase = strCase & " WHEN " & k & " THEN @k" & k
-                        fncPara("k" & k, gPara取得(k).intTotal41)
+                        subPara_Add("k" & k, gPara取得(k).intTotal41)
                     End If
                 Next
                 If strCase <> "" Then
@@ -174,7 +174,7 @@ Public Class Frm集計明細
                 End If
                 If gPara取得(11).blnGetFlag Then    '売上
                     strPart.Add("SELECT U.TENPO, U.SYOHN, 0, @k11 * U.KOSU FROM URIAGE U LEFT JOIN TD ON TD.TENPO = U.TENPO WHERE U.URIDATE > " & strTD)
-                    fncPara("k11", gPara取得(11).intTotal41)
+                    subPara_Add("k11", gPara取得(11).intTotal41)
                 End If
             End If
             If strPart.Count = 0 Then
@@ -193,7 +193,7 @@ Public Class Frm集計明細
             Dim strTenpo As String = fnc範囲条件("S.TENPO", 3, mblnTenpoFree, mudtTENPO_SET)
             If gblnTanaJanFlag Then
                 strTenpo = " AND (S.TENPO = @zen OR TRUE" & strTenpo & ")"
-                fncPara("zen", gint全店情報)
+                subPara_Add("zen", gint全店情報)
             End If
             strWhere = strWhere & strTenpo
         End If
@@ -207,7 +207,7 @@ Public Class Frm集計明細
         strWhere = strWhere & fnc範囲条件("S.SYOHN", 10, False, Nothing)
         If gPara基本(26).blnWhereFlag Then
             strWhere = strWhere & " AND P.HINBAN COLLATE ""C"" BETWEEN @hin1 AND @hin2"
-            fncPara("hin1", gstrHINBANFrom) : fncPara("hin2", gstrHINBANTo)
+            subPara_Add("hin1", gstrHINBANFrom) : subPara_Add("hin2", gstrHINBANTo)
         End If
         strWhere = strWhere & fnc範囲条件("P.COLOR", 27, False, Nothing)
         strWhere = strWhere & fnc範囲条件("P.SIZE", 28, False, Nothing)
@@ -251,14 +251,14 @@ Public Class Frm集計明細
             Return ""
         End If
         If blnFree Then
-            fncPara("set" & i, intSet)
+            subPara_Add("set" & i, intSet)
             Return " AND " & strCol & " = ANY(@set" & i & ")"
         End If
-        fncPara("f" & i, gPara基本(i).lngFrom) : fncPara("t" & i, gPara基本(i).lngTo)
+        subPara_Add("f" & i, gPara基本(i).lngFrom) : subPara_Add("t" & i, gPara基本(i).lngTo)
         Return " AND " & strCol & " BETWEEN @f" & i & " AND @t" & i
     End Function
 
-    Private Sub fncPara(ByVal strName As String, ByVal objValue As Object)
+    Private Sub subPara_Add(ByVal strName As String, ByVal objValue As Object)
         If mcmd.Parameters.Contains(strName) = False Then
             mcmd.Parameters.AddWithValue(strName, objValue)
         End If

@@ -41,7 +41,7 @@ Public Module ModMT0224_Main
     Public gintIni端末 As Integer
     Public gstrIni端末名称 As String = ""
     Public glngIni担当者 As Long
-    Public gintInt複数起動 As Integer
+    Public gintIni複数起動 As Integer
     Public gstrIniオラクル As String = ""
     Public gstrIniCSV_READ_PATH As String = ""
     Public gstrIniCSV_READ_PATHLast As String = ""
@@ -171,7 +171,7 @@ Public Module ModMT0224_Main
 
     'コマンド引数
     Public Structure CommandData
-        Dim mstrConnand As String
+        Dim mstrCommand As String
     End Structure
     Public gudtCommandData(0 To 5) As CommandData
 

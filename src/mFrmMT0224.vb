@@ -197,7 +197,7 @@ Public Class mFrmMT0224
         gintIni端末 = CInt(gobjCommDB.Xml初期設定.Xml端末)
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = CLng(gobjCommDB.Xml初期設定.Xml担当者)
-        gintInt複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
+        gintIni複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -445,10 +445,10 @@ Public Class mFrmMT0224
     ''' empty first field, which gives type 0. Val takes the leading number, so "3,abc" gives 3.
     ''' </summary>
     Private Sub subCommand_処理()
-        If gudtCommandData(1).mstrConnand = "" Then
+        If gudtCommandData(1).mstrCommand = "" Then
             gint処理タイプ = 0
         Else
-            gint処理タイプ = CInt(Val(gudtCommandData(1).mstrConnand))
+            gint処理タイプ = CInt(Val(gudtCommandData(1).mstrCommand))
         End If
     End Sub
 
@@ -804,15 +804,15 @@ Public Class mFrmMT0224
         For intLoopC = 0 To strData.GetUpperBound(0)
             Select Case intLoopC
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
             End Select
         Next
     End Sub
@@ -1206,24 +1206,24 @@ Public Class mFrmMT0224
     Private Sub subdtbData_To_dtbMain_Syori(ByVal intType As Integer)
         Dim iCnt As Integer
         Dim iMAX As Integer
-        Dim ROW41 As DataRow
+        Dim dROW As DataRow
         With gFrm集計明細
             Select Case intType
                 Case 1
                     iMAX = .gudtOutTable_1.Rows.Count
                     For iCnt = 0 To iMAX - 1
-                        ROW41 = .gudtOutTable_1.Rows(iCnt)
+                        dROW = .gudtOutTable_1.Rows(iCnt)
                         ' Rows with product code 0 are skipped for sales and stock. The detail
                         ' passes (10, 11) take every row.
-                        If CLng(ROW41("GSYOHN")) <> 0 Then
+                        If CLng(dROW("GSYOHN")) <> 0 Then
                             subRowData_Syori(intType, .gudtOutTable_1.Rows(iCnt))
                         End If
                     Next
                 Case 2
                     iMAX = .gudtOutTable_1.Rows.Count
                     For iCnt = 0 To iMAX - 1
-                        ROW41 = .gudtOutTable_1.Rows(iCnt)
-                        If CLng(ROW41("GSYOHN")) <> 0 Then
+                        dROW = .gudtOutTable_1.Rows(iCnt)
+                        If CLng(dROW("GSYOHN")) <> 0 Then
                             subRowData_Syori(intType, .gudtOutTable_1.Rows(iCnt))
                         End If
                     Next
@@ -1344,14 +1344,14 @@ Public Class mFrmMT0224
         Dim iMax As Integer
         Dim dRow As DataRow
         Dim intZaiko As Integer
-        Dim decUri_Kosu As Integer
+        Dim intUri_Kosu As Integer
         iMax = gdtbMain.Rows.Count - 1
         ' Walks the table from the last row to the first because rows are removed inside the loop.
         ' Going forward, each removal would shift the next row into the current index and it would
         ' be skipped.
         For iCnt = iMax To 0 Step -1
             dRow = gdtbMain.Rows(iCnt)
-            decUri_Kosu = CInt(dRow("UKOSU"))       '売上数
+            intUri_Kosu = CInt(dRow("UKOSU"))       '売上数
             intZaiko = CInt(dRow("ZKOSU"))           '在庫数
             ' Rows are kept only when stock is within the closed range set on screen. With a range
             ' of 0 to 5, stock 0 and 5 stay, while 6 and -1 are removed. CInt rounds half to even,
@@ -1359,7 +1359,7 @@ Public Class mFrmMT0224
             If intZaiko >= gintZaiko_Min And intZaiko <= gintZaiko_Max Then
                 ' When the "sales zero excluded" box is checked, a row inside the stock range is
                 ' still removed if its sales count is zero or negative.
-                If gblnZero_Ukosu = True And decUri_Kosu <= 0 Then
+                If gblnZero_Ukosu = True And intUri_Kosu <= 0 Then
                     '削除
                     gdtbMain.Rows.Remove(dRow)
                 End If
