@@ -267,11 +267,11 @@ Public Class Frmプリント範囲
             End With
         Next
         '処理店舗が決まっている時はその店舗だけ
-        If gintIni処理店舗 <> 99999 Then
+        If gintIni処理店舗 <> gint全店情報 Then
             txt店舗From.Text = CStr(gintIni処理店舗)
             txt店舗To.Text = CStr(gintIni処理店舗)
         End If
-        txt店舗From.Enabled = gintIni処理店舗 = 99999
+        txt店舗From.Enabled = gintIni処理店舗 = gint全店情報
         txt店舗To.Enabled = txt店舗From.Enabled
         mbtn選択(1).Enabled = txt店舗From.Enabled
         For intK As Integer = 1 To 8

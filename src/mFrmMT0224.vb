@@ -427,7 +427,7 @@ Public Class mFrmMT0224
 
             ' With free store choice, both per-store rows and the total start checked. Otherwise
             ' only per-store rows start checked.
-            If gintIni処理店舗 = 99999 Then
+            If gintIni処理店舗 = gint全店情報 Then
                 .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
                 .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = True
             Else
@@ -904,7 +904,7 @@ Public Class mFrmMT0224
         With gFrmプリント範囲
             ' The first focus follows the store setting. A fixed store skips the store box, and
             ' with no store item the free store picker opens at once.
-            If gintIni処理店舗 = 99999 Then
+            If gintIni処理店舗 = gint全店情報 Then
                 If .gudt項目Data(1).mintFlag = 1 Then
                     .txt店舗From.Focus()
                 Else
@@ -1645,7 +1645,7 @@ Public Class mFrmMT0224
             If gudt項目Data(1).mintFlag <> 0 Then
                 ' Processing store 99999 lets staff choose stores. Any other value restricts every
                 ' pass to that single store.
-                If gintIni処理店舗 = 99999 Then
+                If gintIni処理店舗 = gint全店情報 Then
                     '範囲指定の場合
                     If gudt項目Data(1).mintFlag = 10 Or gudt項目Data(1).mintFlag = 11 Then
                         sub店舗_範囲_To_集計()
